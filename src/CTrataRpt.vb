@@ -43,7 +43,7 @@ Public Class CTrataRpt
         Dim sFileName As String = (New PRD1LibNET.CFunGen.CPaths).CaminhoRelatorios & sNomeRPT
 
         crReport = New CrystalDecisions.CrystalReports.Engine.ReportDocument
-        crReport.Load("..\..\Fiscalizacao.rpt")
+        crReport.Load(sFileName)
 
         sTitle = crReport.SummaryInfo.ReportTitle
 
