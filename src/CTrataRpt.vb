@@ -141,16 +141,14 @@ e8_ERRODE_CONECAO:
         erg_src = Err.Source & ".Imprimir"
 
         ' The error is rethrown with the same number, with ".Imprimir" added to the source. The
-        ' first table name is appended when the report has tables.
+        ' first table name is appended when the report has tables, and the report is closed.
         If Not crReport Is Nothing Then
             If crReport.Database.Tables.Count > 0 Then
-                Err.Raise(ergN, erg_src, erg_s & "(DLLName: " & crReport.Database.Tables.Item(1).Name & ")")
-            Else
-                Err.Raise(ergN, erg_src, erg_s)
+                erg_s = erg_s & "(DLLName: " & crReport.Database.Tables.Item(1).Name & ")"
             End If
-        Else
-            Err.Raise(ergN, erg_src, erg_s)
+            crReport.Close()
         End If
+        Err.Raise(ergN, erg_src, erg_s)
         Exit Function
     End Function
 
@@ -211,9 +209,9 @@ e8_ERRODE_CONECAO:
 
 
             'Testa se algum campo novo foi inserido ou deletado...
-            For iCurrentField = 0 To objRPT.DataDefinition.FormulaFields.Count - 1
-                If Trim(objRPT.DataDefinition.FormulaFields(iCurrentField).Name) <> "" Then
-                    sFieldN = Trim(objRPT.DataDefinition.FormulaFields(iCurrentField).Name)
+            For iCurrentField = 0 To UBound(sFormulas)
+                If Trim(sFormulas(iCurrentField)) <> "" Then
+                    sFieldN = Trim(sFormulas(iCurrentField))
 
                     If InStr(sFieldN, "=") > 0 Then
                         sFieldN = Trim(Mid(sFieldN, 1, InStr(sFieldN, "=") - 1))
@@ -249,6 +247,8 @@ e8_ERRODE_CONECAO:
         ' True only when no missing name was recorded.
         VerificaFormulas = iIndexFF = 0
 
+        ' Only the copy loaded here is closed; the caller's report stays open.
+        If bETemAcumNaFF Then reportObjZ.Close()
         reportObjZ = Nothing
         oFields = Nothing
         objFF = Nothing

@@ -31,6 +31,13 @@ Namespace CrystalReports.Engine
             _ReportFileName = filename
         End Sub
 
+        ' Lets go of what Load read.
+        Public Sub Close()
+            DataDefinition.FormulaFields.Lista.Clear()
+            Database.Tables.Lista.Clear()
+            _ReportFileName = ""
+        End Sub
+
         ' What the report shows: its title, its selection formula and each formula field with its text.
         Friend Function Linhas() As List(Of String)
             Linhas = New List(Of String) From {SummaryInfo.ReportTitle, "Seleção: " & RecordSelectionFormula}
