@@ -19,7 +19,7 @@ Public Class CTrataRpt
 
         Dim oRptFModel As CrystalDecisions.CrystalReports.Engine.FormulaFieldDefinition
         Dim oRptFModels As CrystalDecisions.CrystalReports.Engine.FormulaFieldDefinitions
-        Dim frm02 As frmShowRelatorio
+        Dim frmRelatorio As frmShowRelatorio
         Dim sFieldN, sTitle, sTabTab, sExpN As String
 
         Dim crReport As CrystalDecisions.CrystalReports.Engine.ReportDocument
@@ -30,14 +30,14 @@ Public Class CTrataRpt
 
         Dim sSysFFs(-1) As String
 
-        On Error GoTo e7_ERRO_APAGAREsp
+        On Error GoTo ErroFormulasVazias
 
         'Testa se está sendo passada uma fórmula de seleção...
         If UBound(sFormulas) > 0 Then
 
         End If
 
-        On Error GoTo e8_ERRODE_CONECAO
+        On Error GoTo ErroRelatorio
         Dim sError As String
 
         Dim sFileName As String = (New PRD1LibNET.CFunGen.CPaths).CaminhoRelatorios & sNomeRPT
@@ -104,36 +104,36 @@ Public Class CTrataRpt
                 If Right(sFF, 1) = "'" Then sFF = Left(sFF, Len(sFF) - 1)
                 sFF = Replace(sFF, "'", "´")
                 sFF = "'" & sFF & "'"
-                ' A name the report lacks raises here and is rethrown by the handler at e8.
+                ' A name the report lacks raises here and is rethrown by the handler at ErroRelatorio.
                 oRptFModel = oRptFModels.Item(sFieldN)
                 oRptFModel.Text = sFF
             End If
         Next
 
-        On Error GoTo e8_ERRODE_CONECAO
+        On Error GoTo ErroRelatorio
 
         sTitle = ""
         sTabTab = ""
         sExpN = ""
 
         'Create a new window.
-        frm02 = New frmShowRelatorio(crReport)
+        frmRelatorio = New frmShowRelatorio(crReport)
         ' Show is modeless, so this returns while the preview stays open.
-        frm02.Show()
+        frmRelatorio.Show()
 
         Exit Function
 
-e2_ERRODE_TESTEPRECESSAO:
+ErroTesteProcessao:
         Dim bE As Boolean = Err.Number = 402 Or Err.Number = 401
         Resume Next
 
-e7_ERRO_APAGAREsp:
+ErroFormulasVazias:
         If Err.Number = 9 Then
             ReDim sFormulas(0)
             Resume
         End If
 
-e8_ERRODE_CONECAO:
+ErroRelatorio:
         Dim ergN, erg_s, erg_src As Object
 
         ergN = Err.Number
@@ -153,10 +153,10 @@ e8_ERRODE_CONECAO:
     End Function
 
     Public Function VerificaFormulas(ByVal objRPT As Object, ByRef sInex() As String, ByVal sFormulas() As String) As Boolean
-        Dim bETemAcumNaFF As Boolean
+        Dim bRecarrega As Boolean
         Dim oFields As Object
         Dim objFF As Object
-        Dim reportObjZ As CrystalDecisions.CrystalReports.Engine.ReportDocument
+        Dim crReport As CrystalDecisions.CrystalReports.Engine.ReportDocument
         Dim iCurrentField As Integer
         Dim iIndexFF As Integer
         Dim sFieldN As String
@@ -172,24 +172,24 @@ e8_ERRODE_CONECAO:
         On Error Resume Next
 
         'Testa se é um objeto ReportDocument
-        bETemAcumNaFF = Not (Trim(objRPT.ReportFileName) = "")
+        bRecarrega = Not (Trim(objRPT.ReportFileName) = "")
 
         If Err.Number = 0 Then
-            bETemAcumNaFF = False
+            bRecarrega = False
         Else
-            bETemAcumNaFF = True
+            bRecarrega = True
         End If
 
-        On Error GoTo e0_ERRODE_VerificaFormulas
+        On Error GoTo ErroVerificaFormulas
 
-        If bETemAcumNaFF Then
-            reportObjZ = New CrystalDecisions.CrystalReports.Engine.ReportDocument
-            reportObjZ.Load(objRPT.FilePath)
+        If bRecarrega Then
+            crReport = New CrystalDecisions.CrystalReports.Engine.ReportDocument
+            crReport.Load(objRPT.FilePath)
         Else
-            reportObjZ = objRPT
+            crReport = objRPT
         End If
 
-        oFields = reportObjZ.DataDefinition.FormulaFields
+        oFields = crReport.DataDefinition.FormulaFields
         sAllFFs = ""
         For iCurrentField = 0 To oFields.Count - 1
             objFF = oFields.Item(iCurrentField)
@@ -205,7 +205,7 @@ e8_ERRODE_CONECAO:
         sAllFFs = LCase(sAllFFs)
 
         iIndexFF = 0
-        If bETemAcumNaFF Then
+        If bRecarrega Then
 
 
             'Testa se algum campo novo foi inserido ou deletado...
@@ -248,13 +248,13 @@ e8_ERRODE_CONECAO:
         VerificaFormulas = iIndexFF = 0
 
         ' Only the copy loaded here is closed; the caller's report stays open.
-        If bETemAcumNaFF Then reportObjZ.Close()
-        reportObjZ = Nothing
+        If bRecarrega Then crReport.Close()
+        crReport = Nothing
         oFields = Nothing
         objFF = Nothing
 
         Exit Function
-e0_ERRODE_VerificaFormulas:
+ErroVerificaFormulas:
         Err.Raise(Err.Number, Err.Source, Err.Description)
     End Function
 
