@@ -20,7 +20,7 @@ Public Class CTrataRpt
         Dim oRptFModel As CrystalDecisions.CrystalReports.Engine.FormulaFieldDefinition
         Dim oRptFModels As CrystalDecisions.CrystalReports.Engine.FormulaFieldDefinitions
         Dim frmRelatorio As frmShowRelatorio
-        Dim sFieldN, sTitle, sTabTab, sExpN As String
+        Dim sFieldN As String
 
         Dim crReport As CrystalDecisions.CrystalReports.Engine.ReportDocument
 
@@ -44,8 +44,6 @@ Public Class CTrataRpt
 
         crReport = New CrystalDecisions.CrystalReports.Engine.ReportDocument
         crReport.Load(sFileName)
-
-        sTitle = crReport.SummaryInfo.ReportTitle
 
         oRptFModels = crReport.DataDefinition.FormulaFields
         crReport.RecordSelectionFormula = sSelectionFormula
@@ -112,20 +110,12 @@ Public Class CTrataRpt
 
         On Error GoTo ErroRelatorio
 
-        sTitle = ""
-        sTabTab = ""
-        sExpN = ""
-
         'Create a new window.
         frmRelatorio = New frmShowRelatorio(crReport)
         ' Show is modeless, so this returns while the preview stays open.
         frmRelatorio.Show()
 
         Exit Function
-
-ErroTesteProcessao:
-        Dim bE As Boolean = Err.Number = 402 Or Err.Number = 401
-        Resume Next
 
 ErroFormulasVazias:
         If Err.Number = 9 Then
